@@ -102,7 +102,7 @@ Public Class c2ExcelNPOI
 
             If Not Columnas Is Nothing Then
                 pSel.MoveFirst()
-                ContCols = 0
+                ContRows = 0
                 ContCols = 0
                 'cabeceras y columnas
                 CrearCabecerasParacolumnas(MiSheet, Seleccionable, Columnas, NivelDeAgrupacion:=0)
