@@ -71,6 +71,7 @@ Public Class c2ExcelNPOI
             'Sesión nueva
             MiWorkbook = New XSSFWorkbook
             MiSheet = MiWorkbook.CreateSheet("Hoja 1")
+            pSelectionCellStyle = Nothing
             ListaCamposXColumna = New ArrayList
 
             'Recuperar todos los datos de Ayuda
