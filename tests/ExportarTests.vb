@@ -23,6 +23,12 @@ Public Class ExportarTests
         Return x.Sheet
     End Function
 
+    Private Function ExportadorDeUnTornillo() As c2ExcelNPOI
+        Columna("Articulo", eTipoCampoformulario.Texto)
+        dt.Rows.Add(1, "Tornillo")
+        Return New c2ExcelNPOI(campo, New cSelect_(dt))
+    End Function
+
     Private Shared Function Textos(ByVal fila As IRow) As String()
         Return fila.Cells.Select(Function(c) c.ToString).ToArray
     End Function
@@ -75,9 +81,7 @@ Public Class ExportarTests
 
     <Fact>
     Public Sub CrearWorkBook_DosVecesEmpiezaCadaHojaEnLaFilaCero()
-        Columna("Articulo", eTipoCampoformulario.Texto)
-        dt.Rows.Add(1, "Tornillo")
-        Dim x As New c2ExcelNPOI(campo, New cSelect_(dt))
+        Dim x As c2ExcelNPOI = ExportadorDeUnTornillo()
         Exportar(x)
 
         Dim hoja As ISheet = Exportar(x)
@@ -88,9 +92,7 @@ Public Class ExportarTests
 
     <Fact>
     Public Sub WriteToFile_EscribeElXlsxOInformaDelError()
-        Columna("Articulo", eTipoCampoformulario.Texto)
-        dt.Rows.Add(1, "Tornillo")
-        Dim x As New c2ExcelNPOI(campo, New cSelect_(dt))
+        Dim x As c2ExcelNPOI = ExportadorDeUnTornillo()
         Exportar(x)
         Dim ruta As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString & ".xlsx")
 
