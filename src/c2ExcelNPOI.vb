@@ -125,6 +125,7 @@ Public Class c2ExcelNPOI
 
                         'solo cajón de sastre
                         CrearRowDeDeDatos(MiSheet, sId, False, Seleccionable, Columnas)
+                        sIdsRepetidos.Add(sId)
 
                         pSel.MoveNext()
                     End If
