@@ -448,7 +448,7 @@ Public Class c2ExcelNPOI
             End If
 
             If sValor.Trim.StartsWith(cUtilCaracteresEspeciales.INDICADOR_CODIGOHTML_NET) Then
-                sValor = sValor.Trim.Substring(1, sValor.Length - 1)
+                sValor = sValor.Trim.Substring(1)
             End If
 
             'Ancho
