@@ -207,7 +207,7 @@ Public Class c2ExcelNPOI
                 Return Cols
             End If
         Catch ex As Exception
-            TrataError(ex, "PrepararColumnas[" & CampoForm.Nombre & "]", "", False)
+            TrataError(ex, "PrepararColumnas[" & CampoForm.Nombre & "]", "", True)
             Return Nothing
         End Try
     End Function
