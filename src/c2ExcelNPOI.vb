@@ -75,12 +75,7 @@ Public Class c2ExcelNPOI
             ListaCamposXColumna = New ArrayList
 
             'Recuperar todos los datos de Ayuda
-            cUtilCadena.IsNull(DatoForm.IdRegistroDatos)
-
             CampoForm.AuxOmitirPadreIdEnSQLColumnas(DatoForm.IdRegistroDatos)
-
-            Dim Titulo As String = CampoForm.Nombre
-
 
             Dim Columnas As ArrayList = PrepararColumnas()
 
@@ -113,7 +108,6 @@ Public Class c2ExcelNPOI
                 ' what the selection column looks up.
                 If cUtilCadena.IsNull(sCampoParaColumnas) Then sCampoParaColumnas = "Id"
                 Dim sIdsRepetidos As New ArrayList
-                Dim aCompuestovMultiple As New ArrayList
                 pSel.MoveFirst()
 
                 Do While Not pSel.EOF
@@ -156,7 +150,6 @@ Public Class c2ExcelNPOI
                     MiSheet.AutoSizeColumn(iColAutoSize)
                     If Not col.campo Is Nothing Then
                         Dim wAuto As Integer = col.campo.Width
-                        Dim wEx As Integer = MiSheet.GetColumnWidth(iColAutoSize)
                         If wAuto > MiSheet.GetColumnWidth(iColAutoSize) Then MiSheet.SetColumnWidth(iColAutoSize, wAuto)
                     End If
                 End If
@@ -274,7 +267,6 @@ Public Class c2ExcelNPOI
                 ' Header cells are always text.
                 FCell.SetCellType(CellType.String)
                 FCell.SetCellValue(sTituloParaColumna)
-                Dim bHasLineBreaks As Boolean = sTituloParaColumna.Contains(vbCrLf)
                 ' There is exactly one entry per header cell. CrearRowDeDeDatos walks this list,
                 ' which keeps each data cell under its header.
                 ListaCamposXColumna.Add(aCampoColumna)
@@ -314,9 +306,6 @@ Public Class c2ExcelNPOI
     End Function
 
     Protected Sub pAuxRellenarCelda(ByVal FCell As ICell, ByVal cc As cCampoColumna)
-
-        Dim ss As String = pSel.Campo(cc.indiceColumna).ToString
-
 
         Try
             ' Columns with no matching form field are exported as translated text.

@@ -34,10 +34,6 @@ Namespace Global._Apunte
             Return pDataTable.Rows(pPos)(aNombre)
         End Function
 
-        Public Function Campo(ByVal aIndice As Integer) As Object
-            Return pDataTable.Rows(pPos)(aIndice)
-        End Function
-
         ''' <summary>The current record's value in the column aIndice, or aPorDefecto where the column, the record or the value is missing.</summary>
         Public Function CampoSiExiste(ByVal aIndice As Integer, ByVal aPorDefecto As Object) As Object
             If EOF OrElse aIndice < 0 OrElse aIndice >= pDataTable.Columns.Count Then Return aPorDefecto
