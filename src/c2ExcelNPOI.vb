@@ -41,7 +41,7 @@ Public Class c2ExcelNPOI
     End Property
 
     Public Sub New(ByVal aCampo As cCatalogProcesoCampo_Formulario, ByVal aSel As cSelect_)
-        MyBase.New(CType(aCampo, cClaseBaseConCCom).MiCom)
+        MyBase.New(aCampo.MiCom)
         pCampoForm = aCampo
         pSel = aSel
     End Sub
@@ -191,7 +191,7 @@ Public Class c2ExcelNPOI
                         Dim aNombreCampo As String = CampoForm.FomularioParaColumnas.NombreCampoXNombrecolumna(aSQLColumnasAGenerar)
                         If CampoForm.FomularioParaColumnas.CamposFormulario.Contains(aNombreCampo) Then
                             ' The field is read through late binding via Object.
-                            If CType(CampoForm.FomularioParaColumnas.CamposFormulario(aNombreCampo), Object).Visible_En_Exportacion_Excel Then Cols.Add(col)
+                            If CampoForm.FomularioParaColumnas.CamposFormulario(aNombreCampo).Visible_En_Exportacion_Excel Then Cols.Add(col)
                         Else
                             Cols.Add(col)
                         End If
@@ -294,7 +294,7 @@ Public Class c2ExcelNPOI
                 'Imprimir columna de selección
                 FCell.CellStyle = SelectionCellStyle
                 FCell.SetCellType(CellType.Numeric)
-                FCell.SetCellValue(CInt(IIf(aSeleccionado, 1, 0)))
+                FCell.SetCellValue(If(aSeleccionado, 1, 0))
             Else
                 pAuxRellenarCelda(FCell, Ccampo)
             End If
@@ -318,7 +318,7 @@ Public Class c2ExcelNPOI
                     Case eTipoCampoformulario.Numerico
                         ' With "numerictxt" the number is exported as translated text instead of
                         ' as a numeric cell.
-                        If CType(cc.campo, cCatalogComponentePlan).PropiedadesAvanzadas.ItemValueBool("numerictxt", False) Then
+                        If cc.campo.PropiedadesAvanzadas.ItemValueBool("numerictxt", False) Then
                             pRellenarCelda_Generico(FCell, cc, True)
                         Else
                             ' CONFIG_CULTURA selects typed numeric cells with an Excel format.
@@ -357,7 +357,7 @@ Public Class c2ExcelNPOI
                 End Select
             End If
         Catch ex As Exception
-            TrataError(ex, "pAuxRellenarCelda[" & CType(CampoForm, cCatalogProcesoCampo).MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
+            TrataError(ex, "pAuxRellenarCelda[" & CampoForm.MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
         End Try
 
 
@@ -419,7 +419,7 @@ Public Class c2ExcelNPOI
             FCell.SetCellType(CellType.String)
             FCell.SetCellValue(sValor)
         Catch ex As Exception
-            TrataError(ex, "pRellenarCelda_Texto[" & CType(CampoForm, cCatalogProcesoCampo).MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
+            TrataError(ex, "pRellenarCelda_Texto[" & CampoForm.MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
         End Try
 
     End Sub
@@ -452,7 +452,7 @@ Public Class c2ExcelNPOI
             FCell.SetCellType(CellType.String)
             FCell.SetCellValue(sValor)
         Catch ex As Exception
-            TrataError(ex, "pRellenarCelda_TextoLargo[" & CType(CampoForm, cCatalogProcesoCampo).MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
+            TrataError(ex, "pRellenarCelda_TextoLargo[" & CampoForm.MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
         End Try
 
     End Sub
@@ -470,7 +470,7 @@ Public Class c2ExcelNPOI
     Protected Sub pRellenarCelda_NumeroEntero(ByVal FCell As ICell, ByVal cc As cCampoColumna)
         If cc.Style Is Nothing Then cc.Style = NumericCellStyle
         FCell.CellStyle = cc.Style
-        If CType(cc.campo, cCatalogComponentePlan).PropiedadesAvanzadas.ItemValueBool("numerictxt", False) Then
+        If cc.campo.PropiedadesAvanzadas.ItemValueBool("numerictxt", False) Then
             FCell.SetCellType(CellType.String)
 
         ElseIf MiCom.Habilitado("CONFIG_CULTURA") Then
@@ -539,14 +539,14 @@ Public Class c2ExcelNPOI
 
                 'Conversión a la TimeZone del Empleado
 
-                Dim bConvertirTimeZoneEmpleado As Boolean = CType(CampoForm, cCatalogComponentePlan).PropiedadesAvanzadas.ItemValueBool("user_timezone", False)
+                Dim bConvertirTimeZoneEmpleado As Boolean = CampoForm.PropiedadesAvanzadas.ItemValueBool("user_timezone", False)
                 ' The time zone switch is read from the form's advanced properties, not the column
                 ' field's, so it applies to every date column.
                 If bConvertirTimeZoneEmpleado = True Then f.ConvertToTimeZone(MiCom.MiEmpleadoObject.TimeZone)
 
                 ' An empty date, or a value that is not a cCIBFechaBase, leaves the cell blank
                 ' with the date style applied.
-                If Not CType(cc.campo.MiDatoProceso.ObjValor, cCIBFechaBase).IsNothing Then _
+                If Not f.IsNothing Then _
                     FCell.SetCellValue(f.Fecha)
             End If
             Return
@@ -570,7 +570,7 @@ Public Class c2ExcelNPOI
                 ' Excel stores a time as a fraction of a day, so 18:30 gives 18/24 + 30/60/24 ≈
                 ' 0.7708. Seconds are not included. A value that is not a cCIBHora leaves the cell
                 ' empty but styled.
-                FCell.SetCellValue(CDbl(CDec(f.Hora) / CDec(24) + CDec(f.Minuto) / CDec(60) / CDec(24)))
+                FCell.SetCellValue(CDbl(CDec(f.Hora) / 24 + CDec(f.Minuto) / 60 / 24))
                 Return
             End If
         Else
@@ -600,7 +600,7 @@ Public Class c2ExcelNPOI
             FCell.CellStyle = cc.Style
             FCell.SetCellValue(sValor)
         Catch ex As Exception
-            TrataError(ex, "pRellenarCelda_Generico[" & CType(CampoForm, cCatalogProcesoCampo).MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
+            TrataError(ex, "pRellenarCelda_Generico[" & CampoForm.MiFormulario.Nombre & "." & cc.campo.Nombre & "]", "", False)
         End Try
 
     End Sub
