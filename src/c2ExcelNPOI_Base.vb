@@ -21,7 +21,7 @@ Public Class c2ExcelNPOI_Base : Inherits cClaseBaseConCCom
 	Public Sub Inicializar()
 		' This must run before any style property, CreateDataFormat or WriteToFile is used,
 		' because until then the workbook is Nothing.
-		MiWorkbook = New Global.NPOI.XSSF.UserModel.XSSFWorkbook
+		MiWorkbook = New XSSFWorkbook
 		MiSheet = Me.MiWorkbook.CreateSheet("Hoja 1")
 
 	End Sub
@@ -52,7 +52,7 @@ Public Class c2ExcelNPOI_Base : Inherits cClaseBaseConCCom
 		' below adds another one; callers styling many cells should read a property once and
 		' reuse the result.
 		Resul = MiWorkbook.CreateCellStyle
-		Resul.Alignment = Global.NPOI.SS.UserModel.HorizontalAlignment.Left
+		Resul.Alignment = HorizontalAlignment.Left
 		Resul.VerticalAlignment = VerticalAlignment.Top
 		Resul.WrapText = True
 		Resul.BorderLeft = BorderStyle.Thin
@@ -80,10 +80,10 @@ Public Class c2ExcelNPOI_Base : Inherits cClaseBaseConCCom
 			Resul.BorderBottom = BorderStyle.Medium
 			'
 			Resul.Alignment = HorizontalAlignment.Center
-			Resul.FillForegroundColor = Global.NPOI.SS.UserModel.IndexedColors.Grey25Percent.Index
+			Resul.FillForegroundColor = IndexedColors.Grey25Percent.Index
 			' The fill colour only shows once a fill pattern is set, so these two lines go
 			' together.
-			Resul.FillPattern = Global.NPOI.SS.UserModel.FillPattern.SolidForeground
+			Resul.FillPattern = FillPattern.SolidForeground
 			'
 			Dim miFont As IFont = MiWorkbook.CreateFont()
 			miFont.Boldweight = FontBoldWeight.Bold
@@ -109,7 +109,7 @@ Public Class c2ExcelNPOI_Base : Inherits cClaseBaseConCCom
 			Dim Resul As XSSFCellStyle
 			'se parte del estilo basico y se hacen modificaciones
 			Resul = pGenerarEstiloBasico()
-			Resul.Alignment = Global.NPOI.SS.UserModel.HorizontalAlignment.Right
+			Resul.Alignment = HorizontalAlignment.Right
 
 			Return Resul
 		End Get
@@ -120,7 +120,7 @@ Public Class c2ExcelNPOI_Base : Inherits cClaseBaseConCCom
 			Dim Resul As XSSFCellStyle
 			'se parte del estilo basico y se hacen modificaciones
 			Resul = pGenerarEstiloBasico()
-			Resul.Alignment = Global.NPOI.SS.UserModel.HorizontalAlignment.Center
+			Resul.Alignment = HorizontalAlignment.Center
 
 			Return Resul
 		End Get
@@ -137,7 +137,7 @@ Public Class c2ExcelNPOI_Base : Inherits cClaseBaseConCCom
 			Dim Resul As XSSFCellStyle
 			'se parte del estilo basico y se hacen modificaciones
 			Resul = pGenerarEstiloBasico()
-			Resul.Alignment = Global.NPOI.SS.UserModel.HorizontalAlignment.Right
+			Resul.Alignment = HorizontalAlignment.Right
 
 			Return Resul
 		End Get
