@@ -133,14 +133,14 @@ Public Class c2ExcelNPOI
             ' selection column, so iColAutoSize is the cell index of that column.
             For Each col As cCampoColumna In ListaCamposXColumna
                 If col.width > 0 Then
-                    Dim MaxWidth As Integer = 256
+                    Dim UnidadesPorCaracter As Integer = 256
                     Dim AnchoMedioLetraArial_apx7Px As Integer = 7
                     Dim AnchoDeseado_Px As Integer = ConvertDim.Ancho2Px(col.width, MiCom)
                     ' Column width is counted in 1/256 of a character, with a character taken as
                     ' about 7 px. A width that converts to 70 px gives 256 * (70 / 7) = 2560,
                     ' which is ten characters. "/" is floating point division here, and the
                     ' product is rounded when stored as Integer.
-                    Dim AnchoCalculado As Integer = MaxWidth * (AnchoDeseado_Px / AnchoMedioLetraArial_apx7Px)
+                    Dim AnchoCalculado As Integer = UnidadesPorCaracter * (AnchoDeseado_Px / AnchoMedioLetraArial_apx7Px)
                     MiSheet.SetColumnWidth(iColAutoSize, AnchoCalculado)
                 Else
 
@@ -149,8 +149,8 @@ Public Class c2ExcelNPOI
                     ' Width is used.
                     MiSheet.AutoSizeColumn(iColAutoSize)
                     If Not col.campo Is Nothing Then
-                        Dim wAuto As Integer = col.campo.Width
-                        If wAuto > MiSheet.GetColumnWidth(iColAutoSize) Then MiSheet.SetColumnWidth(iColAutoSize, wAuto)
+                        Dim wCampo As Integer = col.campo.Width
+                        If wCampo > MiSheet.GetColumnWidth(iColAutoSize) Then MiSheet.SetColumnWidth(iColAutoSize, wCampo)
                     End If
                 End If
 
